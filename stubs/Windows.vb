@@ -99,7 +99,8 @@ Public Class InkManager
         recognizer = r
     End Sub
 
-    ' A stroke that starts right of every earlier stroke's right edge begins a new character.
+    ' A stroke that starts right of every earlier stroke's right edge begins a new character;
+    ' zinnia gets each character's strokes in the order they were drawn.
     Public Function RecognizeAsync(target As InkRecognitionTarget) As Task(Of IReadOnlyList(Of InkRecognitionResult))
         Dim characters As New List(Of List(Of InkStroke))
         Dim right = Double.NegativeInfinity
@@ -118,7 +119,7 @@ Public Class InkManager
         Dim side = Math.Max(1, Math.Max(width, height))
         left -= (side - width) / 2
         top -= (side - height) / 2
-        Dim text = $"(character (width {side})(height {side})(strokes " & String.Concat(character.Select(
+        Dim text = $"(character (width {side})(height {side})(strokes " & String.Concat(strokes.Where(AddressOf character.Contains).Select(
             Function(s) "(" & String.Concat(s.Points.Select(Function(q) $"({q.X - left} {q.Y - top})")) & ")")) & "))"
         Dim output = Run(text, "zinnia", "-m", If(recognizer, GetRecognizers()(0)).Model, "-n", "5")
         Return New InkRecognitionResult With {.Candidates = New StreamReader(output).ReadToEnd().Split(vbLf, StringSplitOptions.RemoveEmptyEntries).Skip(1).Select(

@@ -22,8 +22,9 @@ Public Class AppTests
     <Fact>
     Public Sub ClearingEmptiesTheTextTheCanvasAndTheInk()
         Dim lines = Run(Ichi & "recognizeButton click|clearButton click|TextBox1|myCanvas|recognizeButton|" &
-                        "myCanvas pressed 340 150|myCanvas moved 600 150|myCanvas released 600 150|recognizeButton click|TextBox1")
-        Assert.Equal({"TextBox1: ", "myCanvas: 0 children", "recognizeButton: disabled", lines(4), "TextBox1:  一"}, lines.Skip(1))
+                        "myCanvas pressed 380 80|myCanvas moved 520 80|myCanvas released 520 80|myCanvas pressed 340 220|myCanvas moved 560 220|" &
+                        "myCanvas released 560 220|recognizeButton click|TextBox1")
+        Assert.Equal({"TextBox1: ", "myCanvas: 0 children", "recognizeButton: disabled", lines(4), "TextBox1:  二"}, lines.Skip(1))
     End Sub
 
     <Fact>
