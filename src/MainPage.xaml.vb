@@ -42,7 +42,7 @@ Public NotInheritable Class MainPage
             Dim p As PointerPoint = e.GetCurrentPoint(myCanvas)
             prevContactPoint = p.Position
             Dim deviceType As PointerDeviceType = e.Pointer.PointerDeviceType
-            If deviceType = PointerDeviceType.Pen Or deviceType = PointerDeviceType.Mouse Or deviceType = PointerDeviceType.Touch And p.Properties.IsLeftButtonPressed Then
+            If (deviceType = PointerDeviceType.Pen Or deviceType = PointerDeviceType.Mouse Or deviceType = PointerDeviceType.Touch) And p.Properties.IsLeftButtonPressed Then
                 myInkManager.ProcessPointerDown(p)
                 myPenID = p.PointerId
                 e.Handled = True
@@ -92,8 +92,8 @@ Public NotInheritable Class MainPage
         If e.Pointer.PointerId = myPenID Then
             Dim p As PointerPoint = e.GetCurrentPoint(myCanvas)
             myInkManager.ProcessPointerUp(p)
+            myPenID = 0
         End If
-        myPenID = 0
         e.Handled = True
     End Sub
 

@@ -15,8 +15,8 @@ Public Class AppTests
 
     <Fact>
     Public Sub DrawingFollowsOnlyThePointerThatPressed()
-        Assert.Equal({"myCanvas: 1 children", "clearButton: enabled"},
-                     Run("myCanvas pressed 20 150|myCanvas moved 150 150|myCanvas moved 150 300 2|myCanvas released 280 150|myCanvas moved 300 150|myCanvas|clearButton"))
+        Assert.Equal({"myCanvas: 2 children", "clearButton: enabled"},
+                     Run("myCanvas pressed 20 150|myCanvas moved 150 150|myCanvas moved 150 300 2|myCanvas exited 150 300 2|myCanvas moved 200 150|myCanvas released 280 150|myCanvas moved 300 150|myCanvas|clearButton"))
     End Sub
 
     <Fact>
