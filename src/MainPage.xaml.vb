@@ -156,12 +156,11 @@ Public NotInheritable Class MainPage
     End Sub
 
     Private Async Function syokoVoice() As Task
-        Dim player As MediaElement = MediaElement1
         Dim synth As New SpeechSynthesizer()
         Dim ss As SpeechSynthesisStream = Await synth.SynthesizeTextToStreamAsync(readingText)
         ' ContentType tells the player the format of the synthesized audio.
-        player.SetSource(ss, ss.ContentType)
-        player.Play()
+        MediaElement1.SetSource(ss, ss.ContentType)
+        MediaElement1.Play()
     End Function
 
 End Class
