@@ -17,10 +17,6 @@ Public NotInheritable Class MainPage
     Private myPenID As UInteger
 
     Private currentContactPoint As Point
-    Private x1 As Double
-    Private x2 As Double
-    Private y1 As Double
-    Private y2 As Double
     Private readingText As String
 
     Public Sub New()
@@ -63,18 +59,13 @@ Public NotInheritable Class MainPage
             Dim p As PointerPoint = e.GetCurrentPoint(myCanvas)
             currentContactPoint = p.Position
 
-            x1 = prevContactPoint.X
-            y1 = prevContactPoint.Y
-            x2 = currentContactPoint.X
-            y2 = currentContactPoint.Y
-
             ' The canvas shows only these line segments, so the ink manager's strokes are what
             ' gets recognized, not what is seen.
             Dim line = New Shapes.Line With {
-                .X1 = x1,
-                .Y1 = y1,
-                .X2 = x2,
-                .Y2 = y2,
+                .X1 = prevContactPoint.X,
+                .Y1 = prevContactPoint.Y,
+                .X2 = currentContactPoint.X,
+                .Y2 = currentContactPoint.Y,
                 .StrokeThickness = 5,
                 .Stroke = New SolidColorBrush(Windows.UI.Colors.Red)
             }
